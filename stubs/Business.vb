@@ -292,7 +292,7 @@ Namespace Business
         Public Sub NewRow()
             Dim row As DataRow = _Table.NewRow()
             For Each col As DataColumn In _Table.Columns
-                row(col) = If(col.DataType Is GetType(String), CObj(""), Activator.CreateInstance(col.DataType))
+                row(col) = EmptyValue(col.DataType)
             Next
             _Table.Rows.Add(row)
             _Index = _Table.Rows.Count - 1
@@ -300,6 +300,10 @@ Namespace Business
             RaiseEvent SetDefaultValues()
             OnStateChanged()
         End Sub
+
+        Private Shared Function EmptyValue(ByVal ValueType As Type) As Object
+            Return If(ValueType Is GetType(String), CObj(""), Activator.CreateInstance(ValueType))
+        End Function
 
         Public Sub Edit()
             If CurrentRow Is Nothing Then Return
@@ -349,7 +353,7 @@ Namespace Business
                 _Index = i
                 For Each field As String In RequiredFields
                     Dim value As Object = CurrentRow(field)
-                    If IsDBNull(value) OrElse value.Equals(If(TypeOf value Is String, CObj(""), Activator.CreateInstance(value.GetType()))) Then
+                    If IsDBNull(value) OrElse value.Equals(EmptyValue(value.GetType())) Then
                         AddBrokenRule(field, "This field is required.")
                     End If
                 Next
