@@ -343,7 +343,7 @@ Namespace Business
         ''' <summary>
         ''' Checks the rules on every added or changed row; True when none is broken.
         ''' </summary>
-        Public Function CheckRules() As Boolean
+        Private Function CheckRules() As Boolean
             _BrokenRules.Clear()
             Dim current As Integer = _Index
             Dim first As Integer = -1
