@@ -21,6 +21,7 @@ Public Class Form1
             ' Modal, so the form only opens after deployment finishes; the package is looked up
             ' next to the running executable.
             deploy.ShowDialog()
+            deploy.Dispose()
         End If
     End Sub
 
